@@ -1,0 +1,146 @@
+namespace ProductWebApp {
+    using System;
+    using System.ComponentModel;
+    using System.Data;
+    using System.Web;
+    using System.Web.SessionState;
+    using System.Web.UI;
+    using System.Web.UI.WebControls;
+    using System.Web.UI.HtmlControls;
+    
+    public partial class OrderView : System.Web.UI.Page {
+        private System.Web.UI.WebControls.HyperLink _HyperLink1;
+        private System.Web.UI.WebControls.Label _ErrLabel;
+        private System.Web.UI.WebControls.Button _NewButton;
+        private System.Web.UI.WebControls.DataGrid _OrdersGrid;
+        private object designerPlaceholderDeclaration;
+        
+        public OrderView() {
+            this.Load += new System.EventHandler(this.Page_Load);
+            this.Init += new System.EventHandler(this.Page_Init);
+        }
+        
+        [System.Diagnostics.DebuggerStepThroughAttribute()]
+        private void InitializeComponent() {
+        }
+        
+        protected virtual System.Web.UI.WebControls.Label ErrLabel {
+            get {
+                return this._ErrLabel;
+            }
+            [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
+            set {
+                if ((this._ErrLabel != null)) {
+                }
+                this._ErrLabel = value;
+                if ((this._ErrLabel != null)) {
+                }
+            }
+        }
+        
+        protected virtual System.Web.UI.WebControls.Button NewButton {
+            get {
+                return this._NewButton;
+            }
+            [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
+            set {
+                if ((this._NewButton != null)) {
+                    this._NewButton.Click -= new System.EventHandler(this.NewButton_Click);
+                }
+                this._NewButton = value;
+                if ((this._NewButton != null)) {
+                    this._NewButton.Click += new System.EventHandler(this.NewButton_Click);
+                }
+            }
+        }
+        
+        protected virtual System.Web.UI.WebControls.HyperLink HyperLink1 {
+            get {
+                return this._HyperLink1;
+            }
+            [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
+            set {
+                if ((this._HyperLink1 != null)) {
+                }
+                this._HyperLink1 = value;
+                if ((this._HyperLink1 != null)) {
+                }
+            }
+        }
+        
+        protected virtual System.Web.UI.WebControls.DataGrid OrdersGrid {
+            get {
+                return this._OrdersGrid;
+            }
+            [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
+            set {
+                if ((this._OrdersGrid != null)) {
+                    this._OrdersGrid.UpdateCommand -= new System.Web.UI.WebControls.DataGridCommandEventHandler(this.OrdersGrid_UpdateCommand);
+                    this._OrdersGrid.EditCommand -= new System.Web.UI.WebControls.DataGridCommandEventHandler(this.OrdersGrid_EditCommand);
+                    this._OrdersGrid.DeleteCommand -= new System.Web.UI.WebControls.DataGridCommandEventHandler(this.OrdersGrid_DeleteCommand);
+                    this._OrdersGrid.CancelCommand -= new System.Web.UI.WebControls.DataGridCommandEventHandler(this.OrdersGrid_CancelCommand);
+                }
+                this._OrdersGrid = value;
+                if ((this._OrdersGrid != null)) {
+                    this._OrdersGrid.UpdateCommand += new System.Web.UI.WebControls.DataGridCommandEventHandler(this.OrdersGrid_UpdateCommand);
+                    this._OrdersGrid.EditCommand += new System.Web.UI.WebControls.DataGridCommandEventHandler(this.OrdersGrid_EditCommand);
+                    this._OrdersGrid.DeleteCommand += new System.Web.UI.WebControls.DataGridCommandEventHandler(this.OrdersGrid_DeleteCommand);
+                    this._OrdersGrid.CancelCommand += new System.Web.UI.WebControls.DataGridCommandEventHandler(this.OrdersGrid_CancelCommand);
+                }
+            }
+        }
+        
+        private void Page_Init(object sender, System.EventArgs e) {
+            //CODEGEN: This method call is required by the Web Form Designer
+            //Do not modify it using the code editor.
+            InitializeComponent();
+        }
+        
+        private void LoadOrders() {
+            ProductWebApp.ProductsWebSrv.Products Prod = new ProductWebApp.ProductsWebSrv.Products();
+            this.OrdersGrid.DataSource = Prod.GetOrders();
+            this.OrdersGrid.DataMember = "orders";
+            this.OrdersGrid.DataKeyField = "orderid";
+            this.OrdersGrid.DataBind();
+        }
+        
+        private void Page_Load(object sender, System.EventArgs e) {
+            // Put user code to initialize the page here
+            if ((this.IsPostBack == false)) {
+                this.LoadOrders();
+            }
+        }
+        
+        private void NewButton_Click(object sender, System.EventArgs e) {
+            this.LoadOrders();
+            DataRow R = ((DataSet)(this.OrdersGrid.DataSource)).Tables["orders"].NewRow();
+            R["orderid"] = -1;
+            R["customername"] = "";
+            R["total"] = 0;
+            R["zip"] = "";
+            R["address"] = "";
+            R["tel"] = "";
+            R["comment"] = "";
+            R["orderdate"] = DateTime.Now;
+            R["lastupdate"] = DateTime.Now;
+            R["deleted"] = 0;
+            byte[] verbytes = new byte[8];
+            R["version"] = verbytes;
+            ((DataSet)(this.OrdersGrid.DataSource)).Tables["orders"].Rows.Add(R);
+            this.OrdersGrid.DataBind();
+            this.OrdersGrid.EditItemIndex = (this.OrdersGrid.Items.Count - 1);
+            this.OrdersGrid.DataBind();
+        }
+        
+        private void OrdersGrid_CancelCommand(object source, System.Web.UI.WebControls.DataGridCommandEventArgs e) {
+            this.OrdersGrid.EditItemIndex = -1;
+            this.LoadOrders();
+        }
+        
+        private void OrdersGrid_EditCommand(object source, System.Web.UI.WebControls.DataGridCommandEventArgs e) {
+            this.LoadOrders();
+            this.OrdersGrid.EditItemIndex = e.Item.ItemIndex;
+            this.OrdersGrid.DataBind();
+        }
+    }
+}

@@ -142,5 +142,32 @@ namespace ProductWebApp {
             this.OrdersGrid.EditItemIndex = e.Item.ItemIndex;
             this.OrdersGrid.DataBind();
         }
+        
+        private void OrdersGrid_UpdateCommand(object source, System.Web.UI.WebControls.DataGridCommandEventArgs e) {
+            int OrdID = Convert.ToInt32(this.OrdersGrid.DataKeys[e.Item.ItemIndex]);
+            byte[] version = Convert.FromBase64String(((Label)(e.Item.FindControl("version"))).Text);
+            string customername = ((TextBox)(e.Item.FindControl("customername"))).Text;
+            string zip = ((TextBox)(e.Item.FindControl("zip"))).Text;
+            string address = ((TextBox)(e.Item.FindControl("address"))).Text;
+            string tel = ((TextBox)(e.Item.FindControl("tel"))).Text;
+            string comment = ((TextBox)(e.Item.FindControl("comment"))).Text;
+            ProductWebApp.ProductsWebSrv.Products Prod = new ProductWebApp.ProductsWebSrv.Products();
+            bool ret;
+            if ((OrdID < 0)) ret = (Prod.AddOrder(customername, zip, address, tel, comment) >= 0); else {
+                ret = Prod.UpdateOrder(OrdID, version, customername, zip, address, tel, comment);
+            }
+            if ((ret == false)) this.ErrLabel.Text = "更新できませんでした。他のユーザーが変更または削除した可能性があります";
+            this.OrdersGrid.EditItemIndex = -1;
+            this.LoadOrders();
+        }
+        
+        private void OrdersGrid_DeleteCommand(object source, System.Web.UI.WebControls.DataGridCommandEventArgs e) {
+            int OrdID = Convert.ToInt32(this.OrdersGrid.DataKeys[e.Item.ItemIndex]);
+            byte[] version = Convert.FromBase64String(((Label)(e.Item.FindControl("version"))).Text);
+            ProductWebApp.ProductsWebSrv.Products Prod = new ProductWebApp.ProductsWebSrv.Products();
+            if ((Prod.DeleteOrder(OrdID, version) == false)) this.ErrLabel.Text = "削除できませんでした。他のユーザーが変更または削除した可能性があります";
+            this.OrdersGrid.EditItemIndex = -1;
+            this.LoadOrders();
+        }
     }
 }

@@ -138,5 +138,30 @@ namespace ProductWebApp {
             this.ProductsGrid.EditItemIndex = e.Item.ItemIndex;
             this.ProductsGrid.DataBind();
         }
+        
+        private void ProductsGrid_UpdateCommand(object source, System.Web.UI.WebControls.DataGridCommandEventArgs e) {
+            int ProdID = Convert.ToInt32(this.ProductsGrid.DataKeys[e.Item.ItemIndex]);
+            byte[] version = Convert.FromBase64String(((Label)(e.Item.FindControl("version"))).Text);
+            string productname = ((TextBox)(e.Item.FindControl("productname"))).Text;
+            decimal price = Convert.ToDecimal(((TextBox)(e.Item.FindControl("price"))).Text);
+            string comment = ((TextBox)(e.Item.FindControl("comment"))).Text;
+            ProductWebApp.ProductsWebSrv.Products Prod = new ProductWebApp.ProductsWebSrv.Products();
+            bool ret;
+            if ((ProdID < 0)) ret = Prod.AddProduct(productname, price, comment); else {
+                ret = Prod.UpdateProduct(ProdID, version, productname, price, comment);
+            }
+            if ((ret == false)) this.ErrLabel.Text = "更新できませんでした。他のユーザーが変更または削除した可能性があります";
+            this.ProductsGrid.EditItemIndex = -1;
+            this.LoadProducts();
+        }
+        
+        private void ProductsGrid_DeleteCommand(object source, System.Web.UI.WebControls.DataGridCommandEventArgs e) {
+            int ProdID = Convert.ToInt32(this.ProductsGrid.DataKeys[e.Item.ItemIndex]);
+            byte[] version = Convert.FromBase64String(((Label)(e.Item.FindControl("version"))).Text);
+            ProductWebApp.ProductsWebSrv.Products Prod = new ProductWebApp.ProductsWebSrv.Products();
+            if ((Prod.DeleteProduct(ProdID, version) == false)) this.ErrLabel.Text = "削除できませんでした。他のユーザーが変更または削除した可能性があります";
+            this.ProductsGrid.EditItemIndex = -1;
+            this.LoadProducts();
+        }
     }
 }

@@ -9,6 +9,8 @@ Public Class OrdersForm
 		InitializeComponent()
 
 		'Add any initialization after the InitializeComponent() call
+		' Mono's DataGrid throws when it loses focus with no data source, so it starts on an empty table.
+		OrdersGrid.DataSource = New Data.DataTable
 	End Sub
 
 	Private OrdersSet As Data.DataSet
@@ -43,6 +45,8 @@ Public Class OrdersForm
 			Exit Sub
 		End If
 		' Detail rows join OrdersSet so the dialog reads order and details from one set.
+		' The dialog lists the whole details table, so lines merged for an earlier order are cleared first.
+		OrdersSet.Tables("details").Clear()
 		OrdersSet.Merge(detailset)
 		Dim productdetailform As New DetailsForm()
 		productdetailform.SetDetailSet(OrdersSet, ordercurrencymanager.Position)

@@ -15,6 +15,8 @@ Public Class ProductsForm
         InitializeComponent()
 
         'InitializeComponent() 呼び出しの後で初期化処理を追加してください。
+        ' Mono's DataGrid throws when it loses focus with no data source, so it starts on an empty table.
+        ProductsGrid.DataSource = New DataTable
     End Sub
 
     Dim ProductsSet As DataSet

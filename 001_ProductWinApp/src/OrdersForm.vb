@@ -49,7 +49,7 @@ Public Class OrdersForm
 		OrdersSet.Tables("details").Clear()
 		OrdersSet.Merge(detailset)
 		Dim productdetailform As New DetailsForm()
-		productdetailform.SetDetailSet(OrdersSet, ordercurrencymanager.Position)
+		productdetailform.SetDetailSet(OrdersSet, OrdersSet.Tables("orders").Rows.IndexOf(orderrowview.Row))
 		productdetailform.ShowDialog()
 	End Sub
 End Class

@@ -26,9 +26,10 @@ Public Class ProductsForm
         If IsNothing(ProductsSet) Then
             Return DateTime.MinValue
         Else
-            ' On an empty products table, Compute returns DBNull, and this cast does not
-            ' accept it.
-            Return CType(ProductsSet.Tables("products").Compute("Max(lastupdate)", ""), DateTime)
+            ' With no dated row (an empty table, or only rows just added), Compute returns DBNull,
+            ' and the sync starts from the earliest date the service's datetime parameter takes.
+            Dim last As Object = ProductsSet.Tables("products").Compute("Max(lastupdate)", "")
+            Return If(IsDBNull(last), SqlTypes.SqlDateTime.MinValue.Value, CType(last, DateTime))
         End If
 
     End Function
@@ -107,9 +108,10 @@ Public Class ProductsForm
                 ' Rows deleted locally have no Current version, so reading productid from them
                 ' would fail.
                 If row.HasVersion(DataRowVersion.Current) Then
-                    ' Find needs productid to be the primary key of products.
+                    ' Find needs productid to be the primary key of products. A refused row that the
+                    ' merge removed as deleted gives Nothing, and there is nothing to mark.
                     Dim prow As DataRow = ProductsSet.Tables("products").Rows.Find(row("productid"))
-                    If prow.HasVersion(DataRowVersion.Current) Then
+                    If prow IsNot Nothing AndAlso prow.HasVersion(DataRowVersion.Current) Then
                         prow.RowError = row.RowError
                     End If
                 End If

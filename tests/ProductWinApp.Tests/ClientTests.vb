@@ -138,6 +138,34 @@ Public Class ClientTests
              End Sub)
     End Sub
 
+    <Fact> Public Sub Sync_ARefusedRowDeletedOnTheServer_IsDroppedWithoutEnding()
+        Dim gone As String = AddProduct()
+        OnUI(Sub(main)
+                 Dim f As ProductsForm = OpenProducts(main)
+                 Click(f.RefreshBtn)
+                 Find(Products(f), gone)("price") = 1D
+                 Dim g As DataRow = ServerRow(gone)
+                 Assert.True(Srv.DeleteProduct(g("productid"), g("version")))
+                 Assert.Equal("いくつかのデータを書き込めませんでした", MsgText(Click(f.RefreshBtn)))
+                 Assert.Null(Find(Products(f), gone))
+             End Sub)
+    End Sub
+
+    <Fact> Public Sub Sync_FromALoadedSetWithNoProducts_StartsFromTheBeginning()
+        Dim kept As String = AddProduct(), added As String = NewName()
+        OnUI(Sub(main)
+                 Dim f As ProductsForm = OpenProducts(main)
+                 Click(f.RefreshBtn)
+                 Products(f).Clear()
+                 Click(f.SaveBtn)
+                 Click(f.LoadBtn)
+                 Products(f).Rows.Add(New Object() {Nothing, added, 6D})
+                 Assert.Null(Click(f.RefreshBtn))
+                 Assert.True(CInt(Find(Products(f), added)("productid")) > 0)
+                 Assert.NotNull(Find(Products(f), kept))
+             End Sub)
+    End Sub
+
     <Fact> Public Sub SaveThenLoad_BringsBackRowsWithPendingChanges_WhichSyncSends()
         Dim edited As String = AddProduct(), added As String = NewName()
         OnUI(Sub(main)
@@ -170,6 +198,23 @@ Public Class ClientTests
                  Dim row As DataRow = CType(f.OrdersGrid.DataSource, DataSet).Tables("orders").Rows.Find(id)
                  Assert.Equal(customer, row("customername"))
                  Assert.Equal(1300D, CDec(row("total")))
+             End Sub)
+    End Sub
+
+    <Fact> Public Sub Details_OfAnOrderSelectedInASortedList_ShowsThatOrdersHeader()
+        AddOrder(NewName())
+        Dim customer As String = NewName()
+        Dim id As Integer = AddOrder(customer, 10D, 1D)
+        OnUI(Sub(main)
+                 main.MenuViewOrder.PerformClick()
+                 Dim f As OrdersForm = CType(main.ActiveMdiChild, OrdersForm)
+                 Click(f.RefreshBtn)
+                 Dim orders As CurrencyManager = CType(f.BindingContext(f.OrdersGrid.DataSource, "orders"), CurrencyManager)
+                 CType(orders.List, DataView).Sort = "orderid DESC"
+                 f.OrdersGrid.CurrentRowIndex = 0
+                 Dim d As DetailsForm = CType(Click(f.BtnEdit), DetailsForm)
+                 Assert.Equal(CStr(id), d.orderidText.Text)
+                 Assert.Equal(customer, d.customernameText.Text)
              End Sub)
     End Sub
 

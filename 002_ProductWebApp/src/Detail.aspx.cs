@@ -132,7 +132,7 @@ namespace ProductWebApp {
         }
         
         private System.Data.DataSet ReloadOrderDetails(int orderid) {
-            ProductWebApp.ProductsWebSrv.Products Prod = new ProductWebApp.ProductsWebSrv.Products();
+            ProductExcel.ProductsWebSrv.Products Prod = new ProductExcel.ProductsWebSrv.Products();
             DataSet DS = Prod.GetDetails(orderid);
             return DS;
         }
@@ -247,7 +247,7 @@ namespace ProductWebApp {
             decimal price = Convert.ToDecimal(((TextBox)(e.Item.FindControl("price"))).Text);
             int suu = Convert.ToInt32(((TextBox)(e.Item.FindControl("num"))).Text);
             string comm = ((TextBox)(e.Item.FindControl("comment"))).Text;
-            ProductWebApp.ProductsWebSrv.Products Prod = new ProductWebApp.ProductsWebSrv.Products();
+            ProductExcel.ProductsWebSrv.Products Prod = new ProductExcel.ProductsWebSrv.Products();
             DataSet DS2;
             if (pnfromtextbox) DS2 = Prod.GetProductsByName(productname); else {
                 DS2 = Prod.GetProductsByEqualName(productname);
@@ -310,7 +310,7 @@ namespace ProductWebApp {
             // セッションのデータセットを取り出す。
             DataSet DS = ((DataSet)(Session["DataSet"]));
             // ProductsWebSrvを呼び出して、注文表を更新する。
-            ProductWebApp.ProductsWebSrv.Products Prod = new ProductWebApp.ProductsWebSrv.Products();
+            ProductExcel.ProductsWebSrv.Products Prod = new ProductExcel.ProductsWebSrv.Products();
             string newds;
             int I;
             DataRow R;

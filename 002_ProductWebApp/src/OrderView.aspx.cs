@@ -97,7 +97,7 @@ namespace ProductWebApp {
         }
         
         private void LoadOrders() {
-            ProductWebApp.ProductsWebSrv.Products Prod = new ProductWebApp.ProductsWebSrv.Products();
+            ProductExcel.ProductsWebSrv.Products Prod = new ProductExcel.ProductsWebSrv.Products();
             this.OrdersGrid.DataSource = Prod.GetOrders();
             this.OrdersGrid.DataMember = "orders";
             this.OrdersGrid.DataKeyField = "orderid";
@@ -151,7 +151,7 @@ namespace ProductWebApp {
             string address = ((TextBox)(e.Item.FindControl("address"))).Text;
             string tel = ((TextBox)(e.Item.FindControl("tel"))).Text;
             string comment = ((TextBox)(e.Item.FindControl("comment"))).Text;
-            ProductWebApp.ProductsWebSrv.Products Prod = new ProductWebApp.ProductsWebSrv.Products();
+            ProductExcel.ProductsWebSrv.Products Prod = new ProductExcel.ProductsWebSrv.Products();
             bool ret;
             if ((OrdID < 0)) ret = (Prod.AddOrder(customername, zip, address, tel, comment) >= 0); else {
                 ret = Prod.UpdateOrder(OrdID, version, customername, zip, address, tel, comment);
@@ -164,7 +164,7 @@ namespace ProductWebApp {
         private void OrdersGrid_DeleteCommand(object source, System.Web.UI.WebControls.DataGridCommandEventArgs e) {
             int OrdID = Convert.ToInt32(this.OrdersGrid.DataKeys[e.Item.ItemIndex]);
             byte[] version = Convert.FromBase64String(((Label)(e.Item.FindControl("version"))).Text);
-            ProductWebApp.ProductsWebSrv.Products Prod = new ProductWebApp.ProductsWebSrv.Products();
+            ProductExcel.ProductsWebSrv.Products Prod = new ProductExcel.ProductsWebSrv.Products();
             if ((Prod.DeleteOrder(OrdID, version) == false)) this.ErrLabel.Text = "削除できませんでした。他のユーザーが変更または削除した可能性があります";
             this.OrdersGrid.EditItemIndex = -1;
             this.LoadOrders();

@@ -97,7 +97,7 @@ namespace ProductWebApp {
         }
         
         private void LoadProducts() {
-            ProductWebApp.ProductsWebSrv.Products Prod = new ProductWebApp.ProductsWebSrv.Products();
+            ProductExcel.ProductsWebSrv.Products Prod = new ProductExcel.ProductsWebSrv.Products();
             this.ProductsGrid.DataSource = Prod.GetProducts();
             this.ProductsGrid.DataMember = "products";
             this.ProductsGrid.DataKeyField = "productid";
@@ -145,7 +145,7 @@ namespace ProductWebApp {
             string productname = ((TextBox)(e.Item.FindControl("productname"))).Text;
             decimal price = Convert.ToDecimal(((TextBox)(e.Item.FindControl("price"))).Text);
             string comment = ((TextBox)(e.Item.FindControl("comment"))).Text;
-            ProductWebApp.ProductsWebSrv.Products Prod = new ProductWebApp.ProductsWebSrv.Products();
+            ProductExcel.ProductsWebSrv.Products Prod = new ProductExcel.ProductsWebSrv.Products();
             bool ret;
             if ((ProdID < 0)) ret = Prod.AddProduct(productname, price, comment); else {
                 ret = Prod.UpdateProduct(ProdID, version, productname, price, comment);
@@ -158,7 +158,7 @@ namespace ProductWebApp {
         private void ProductsGrid_DeleteCommand(object source, System.Web.UI.WebControls.DataGridCommandEventArgs e) {
             int ProdID = Convert.ToInt32(this.ProductsGrid.DataKeys[e.Item.ItemIndex]);
             byte[] version = Convert.FromBase64String(((Label)(e.Item.FindControl("version"))).Text);
-            ProductWebApp.ProductsWebSrv.Products Prod = new ProductWebApp.ProductsWebSrv.Products();
+            ProductExcel.ProductsWebSrv.Products Prod = new ProductExcel.ProductsWebSrv.Products();
             if ((Prod.DeleteProduct(ProdID, version) == false)) this.ErrLabel.Text = "削除できませんでした。他のユーザーが変更または削除した可能性があります";
             this.ProductsGrid.EditItemIndex = -1;
             this.LoadProducts();

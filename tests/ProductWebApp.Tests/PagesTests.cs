@@ -1,7 +1,7 @@
 namespace ProductWebApp.Tests {
     using System;
     using System.Data;
-    using ProductWebApp.ProductsWebSrv;
+    using ProductExcel.ProductsWebSrv;
     using Xunit;
 
     // Jobs 20-22: the pages under http://localhost/ProductWebApp/, driven as a browser drives them,

@@ -127,6 +127,7 @@ Public Class ClientTests
                  Dim f As ProductsForm = OpenProducts(main)
                  Click(f.RefreshBtn)
                  Find(Products(f), stale)("price") = 1D
+                 Find(Products(f), gone)("price") = 1D
                  Dim s As DataRow = ServerRow(stale), g As DataRow = ServerRow(gone)
                  Assert.True(Srv.UpdateProduct(s("productid"), s("version"), stale, 2D, "server"))
                  Assert.True(Srv.DeleteProduct(g("productid"), g("version")))
@@ -135,19 +136,6 @@ Public Class ClientTests
                  Assert.NotEqual("", Find(t, stale).RowError)
                  Assert.Equal(2D, CDec(Find(t, stale)("price")))
                  Assert.Null(Find(t, gone))
-             End Sub)
-    End Sub
-
-    <Fact> Public Sub Sync_ARefusedRowDeletedOnTheServer_IsDroppedWithoutEnding()
-        Dim gone As String = AddProduct()
-        OnUI(Sub(main)
-                 Dim f As ProductsForm = OpenProducts(main)
-                 Click(f.RefreshBtn)
-                 Find(Products(f), gone)("price") = 1D
-                 Dim g As DataRow = ServerRow(gone)
-                 Assert.True(Srv.DeleteProduct(g("productid"), g("version")))
-                 Assert.Equal("いくつかのデータを書き込めませんでした", MsgText(Click(f.RefreshBtn)))
-                 Assert.Null(Find(Products(f), gone))
              End Sub)
     End Sub
 
@@ -201,24 +189,7 @@ Public Class ClientTests
              End Sub)
     End Sub
 
-    <Fact> Public Sub Details_OfAnOrderSelectedInASortedList_ShowsThatOrdersHeader()
-        AddOrder(NewName())
-        Dim customer As String = NewName()
-        Dim id As Integer = AddOrder(customer, 10D, 1D)
-        OnUI(Sub(main)
-                 main.MenuViewOrder.PerformClick()
-                 Dim f As OrdersForm = CType(main.ActiveMdiChild, OrdersForm)
-                 Click(f.RefreshBtn)
-                 Dim orders As CurrencyManager = CType(f.BindingContext(f.OrdersGrid.DataSource, "orders"), CurrencyManager)
-                 CType(orders.List, DataView).Sort = "orderid DESC"
-                 f.OrdersGrid.CurrentRowIndex = 0
-                 Dim d As DetailsForm = CType(Click(f.BtnEdit), DetailsForm)
-                 Assert.Equal(CStr(id), d.orderidText.Text)
-                 Assert.Equal(customer, d.customernameText.Text)
-             End Sub)
-    End Sub
-
-    <Fact> Public Sub Details_ShowsSelectedOrder_OKCloses_AndDeletedOrderGivesMessage()
+    <Fact> Public Sub Details_ShowsOrderSelectedInASortedList_OKCloses_AndDeletedOrderGivesMessage()
         Dim customer As String = NewName()
         Dim other As Integer = AddOrder(NewName(), 1D, 1D)
         Dim id As Integer = AddOrder(customer, 500D, 2D, 100D, 3D)
@@ -227,6 +198,7 @@ Public Class ClientTests
                  Dim f As OrdersForm = CType(main.ActiveMdiChild, OrdersForm)
                  Click(f.RefreshBtn)
                  Dim orders As CurrencyManager = CType(f.BindingContext(f.OrdersGrid.DataSource, "orders"), CurrencyManager)
+                 CType(orders.List, DataView).Sort = "orderid DESC"
                  Dim select_ = Sub(orderid As Integer) f.OrdersGrid.CurrentRowIndex = Enumerable.Range(0, orders.Count).First(Function(i) CInt(CType(orders.List(i), DataRowView)("orderid")) = orderid)
                  select_(other)
                  Click(f.BtnEdit)

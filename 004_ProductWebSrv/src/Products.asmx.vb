@@ -415,8 +415,8 @@ Public Class Products
     ''' <summary>
     ''' Marks the order's details, then the order itself, as deleted inside one Serializable
     ''' transaction. The result reflects only the orders update: ret2 is 0 when the id is missing or
-    ''' the version is stale. The details count is not checked, so an order with no details deletes
-    ''' normally.
+    ''' the version is stale, and then the transaction is rolled back, so the details stay live. The
+    ''' details count is not checked, so an order with no details deletes normally.
     ''' </summary>
     <WebMethod(Description:="注文の削除")> _
     Public Function DeleteOrder(ByVal orderid As Integer, _
@@ -459,7 +459,12 @@ Public Class Products
             'コマンドの実行
             ret1 = command1.ExecuteNonQuery()
             ret2 = command2.ExecuteNonQuery()
-            trans.Commit()
+            ' The details' update is kept only when the order itself matched.
+            If ret2 = 1 Then
+                trans.Commit()
+            Else
+                trans.Rollback()
+            End If
         Catch ex As SqlException
             If Not IsNothing(trans) Then
                 trans.Rollback()
@@ -782,9 +787,9 @@ Public Class Products
             "deleted, version FROM orders WHERE orderid=@@IDENTITY" _
                                          , SqlConnection1)
 
-        ' UpdatedRowSource is set to None for this command further down, so the SELECT after the
-        ' insert is not copied back. A new order row keeps the orderid and version the client gave
-        ' it, and new detail rows are inserted with whatever reforderid they already carry.
+        ' The SELECT after the insert copies the server-assigned orderid and version into the new
+        ' order row, and the handlers further down move new detail rows that carried the client's
+        ' placeholder orderid onto it.
         With daOrderUpdate.InsertCommand.Parameters
             .Add(New SqlParameter( _
                                "@customername", SqlDbType.NVarChar, 100, _
@@ -918,7 +923,17 @@ Public Class Products
         End With
 
         'SQL Server の場合
-        daOrderUpdate.InsertCommand.UpdatedRowSource = UpdateRowSource.None
+        daOrderUpdate.InsertCommand.UpdatedRowSource = UpdateRowSource.FirstReturnedRecord
+        Dim placeholder As Object = Nothing
+        AddHandler daOrderUpdate.RowUpdating, Sub(sender As Object, e As SqlRowUpdatingEventArgs)
+                                                  If e.StatementType = StatementType.Insert Then placeholder = e.Row("orderid")
+                                              End Sub
+        AddHandler daOrderUpdate.RowUpdated, Sub(sender As Object, e As SqlRowUpdatedEventArgs)
+                                                 If e.StatementType <> StatementType.Insert Then Return
+                                                 For Each detail As DataRow In UpdateDataSet.Tables("details").Select(Nothing, Nothing, DataViewRowState.Added)
+                                                     If detail("reforderid").Equals(placeholder) Then detail("reforderid") = e.Row("orderid")
+                                                 Next
+                                             End Sub
 
         ' SqlDataAdapter の ContinueUpdateOnError プロパティが True
         ' に設定されている場合でも、エラーが発生した時点で例外が

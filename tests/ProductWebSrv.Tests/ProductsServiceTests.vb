@@ -134,6 +134,7 @@ Public Class ProductsServiceTests
         Assert.False(Srv.DeleteOrder(id, old("version")))
         Dim cur As DataRow = OrderRow(id)
         Assert.Equal(renamed, cur("customername"))
+        Assert.Equal(100D, CDec(cur("total")))
         Assert.True(Srv.DeleteOrder(id, cur("version")))
         Assert.Null(OrderRow(id))
         Dim det As DataSet = Srv.GetDetails(id)
@@ -158,5 +159,10 @@ Public Class ProductsServiceTests
         Assert.Equal(10D, CDec(errs(0)("price")))
         Assert.Equal(renamed, OrderRow(id)("customername"))
         Assert.Equal(10D * 5 + 20D * 2, CDec(OrderRow(id)("total")))
+        Dim batch As DataSet = Srv.GetDetails(-1)
+        Dim order As DataRow = batch.Tables("orders").Rows.Add(New Object() {Nothing, NewName()})
+        batch.Tables("details").Rows.Add(New Object() {Nothing, order("orderid"), product("productid"), 7D, 3})
+        Dim newid As Object = Saved(batch, Srv.UpdateOrderDetails(batch)).Tables("orders").Rows(0)("orderid")
+        Assert.Equal(21D, CDec(OrderRow(newid)("total")))
     End Sub
 End Class

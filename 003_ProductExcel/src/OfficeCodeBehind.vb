@@ -68,7 +68,7 @@ Public Class OfficeCodeBehind
         End If
 
         ' Rows are written from row 2 in the order the service returns them, columns 1 to 5; rows
-        ' below the last product keep their earlier contents.
+        ' left below them from an earlier, longer list are emptied.
         Dim row As Integer = 2
 
         For Each dr As DataRow In ds.Tables("products").Rows
@@ -79,5 +79,11 @@ Public Class OfficeCodeBehind
             s.Cells(row, 5).Value = dr("lastupdate")
             row = row + 1
         Next
+        Do Until IsNothing(s.Cells(row, 1).Value)
+            For col As Integer = 1 To 5
+                s.Cells(row, col).Value = Nothing
+            Next
+            row = row + 1
+        Loop
     End Sub
 End Class

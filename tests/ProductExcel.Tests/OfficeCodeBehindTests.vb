@@ -34,10 +34,12 @@ Public Class OfficeCodeBehindTests
     End Sub
 
     <Fact>
-    Public Sub FollowHyperlinkWritesMatchingProductsAndKeepsRowsBelow()
+    Public Sub FollowHyperlinkWritesMatchingProductsAndEmptiesRowsOfALongerList()
         Dim tag As String = AddProduct()
         srv.AddProduct(tag & "b", 80D, "second")
-        sheet.Cells(4, 1).Value = "kept"
+        AddProduct()
+        book.FollowHyperlink(sheet, "B1")
+        Assert.NotNull(sheet.Cells(4, 5).Value)
         sheet.Range("A1").Value = tag
 
         book.FollowHyperlink(sheet, "A1")
@@ -50,7 +52,9 @@ Public Class OfficeCodeBehindTests
                 Assert.Equal(rows(i)(columns(c)), sheet.Cells(i + 2, c + 1).Value)
             Next
         Next
-        Assert.Equal("kept", CStr(sheet.Cells(4, 1).Value))
+        For c As Integer = 1 To 5
+            Assert.Null(sheet.Cells(4, c).Value)
+        Next
     End Sub
 
     <Fact>

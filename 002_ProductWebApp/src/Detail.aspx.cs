@@ -244,8 +244,14 @@ namespace ProductWebApp {
                 productname = ((DropDownList)(e.Item.FindControl("productlist"))).SelectedValue;
                 pnfromtextbox = false;
             }
-            decimal price = Convert.ToDecimal(((TextBox)(e.Item.FindControl("price"))).Text);
-            int suu = Convert.ToInt32(((TextBox)(e.Item.FindControl("num"))).Text);
+            decimal price;
+            int suu;
+            if (!decimal.TryParse(((TextBox)(e.Item.FindControl("price"))).Text, out price) || !int.TryParse(((TextBox)(e.Item.FindControl("num"))).Text, out suu)) {
+                Label NumMsg = ((Label)(e.Item.FindControl("destmsg")));
+                NumMsg.Text = "<BR>価格と数量には数値を入力してください";
+                NumMsg.Visible = true;
+                return;
+            }
             string comm = ((TextBox)(e.Item.FindControl("comment"))).Text;
             ProductExcel.ProductsWebSrv.Products Prod = new ProductExcel.ProductsWebSrv.Products();
             DataSet DS2;

@@ -124,8 +124,10 @@ namespace ProductWebApp.Tests {
             AddProduct(stem + "b", 20m);
             B.Get("Detail.aspx?id=" + Srv.AddOrder(NewName(), "", "", "", ""));
             B.Post("NewButton", "新規");
-            string box = B.TextBoxes(">更新<")[0];
-            B.Click(">更新<", "更新", box, NewName());
+            string box = B.TextBoxes(">更新<")[0], price = B.TextBoxes(">更新<")[1];
+            B.Click(">更新<", "更新", box, stem, price, "abc");
+            Assert.Contains("価格と数量には数値を入力してください", B.Page);
+            B.Click(">更新<", "更新", box, NewName(), price, "0");
             Assert.Contains("該当する商品が見つかりません", B.Page);
             B.Click(">更新<", "更新", box, stem);
             Assert.Contains("該当する商品が複数見つかりました", B.Page);

@@ -125,6 +125,8 @@ Public Class ProductsForm
     Private Sub SaveBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveBtn.Click
 
         Dim fs As IsolatedStorageFileStream
+        ' Before the first sync or load there is no set to save.
+        If IsNothing(ProductsSet) Then Return
         '  ローカルに保存
         fs = New IsolatedStorageFileStream("productsschema.xml", FileMode.Create, FileAccess.Write)
         ProductsSet.WriteXmlSchema(fs)

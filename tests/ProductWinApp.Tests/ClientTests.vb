@@ -158,6 +158,7 @@ Public Class ClientTests
         Dim edited As String = AddProduct(), added As String = NewName()
         OnUI(Sub(main)
                  Dim f As ProductsForm = OpenProducts(main)
+                 Assert.Null(Click(f.SaveBtn))
                  Click(f.RefreshBtn)
                  Dim t As DataTable = Products(f)
                  Find(t, edited)("price") = 333D

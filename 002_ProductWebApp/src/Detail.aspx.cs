@@ -16,7 +16,6 @@ namespace ProductWebApp {
         private System.Web.UI.WebControls.Button _ResetBtn;
         private System.Web.UI.WebControls.Button _AcceptBtn;
         private System.Web.UI.WebControls.Button _NewButton;
-        private object designerPlaceholderDeclaration;
         
         public Detail() {
             this.Init += new System.EventHandler(this.Page_Init);
@@ -65,11 +64,7 @@ namespace ProductWebApp {
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             set {
-                if ((this._ErrLabel != null)) {
-                }
                 this._ErrLabel = value;
-                if ((this._ErrLabel != null)) {
-                }
             }
         }
         
@@ -79,11 +74,7 @@ namespace ProductWebApp {
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             set {
-                if ((this._HyperLink1 != null)) {
-                }
                 this._HyperLink1 = value;
-                if ((this._HyperLink1 != null)) {
-                }
             }
         }
         

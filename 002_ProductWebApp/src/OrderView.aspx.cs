@@ -13,7 +13,6 @@ namespace ProductWebApp {
         private System.Web.UI.WebControls.Label _ErrLabel;
         private System.Web.UI.WebControls.Button _NewButton;
         private System.Web.UI.WebControls.DataGrid _OrdersGrid;
-        private object designerPlaceholderDeclaration;
         
         public OrderView() {
             this.Load += new System.EventHandler(this.Page_Load);
@@ -30,11 +29,7 @@ namespace ProductWebApp {
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             set {
-                if ((this._ErrLabel != null)) {
-                }
                 this._ErrLabel = value;
-                if ((this._ErrLabel != null)) {
-                }
             }
         }
         
@@ -60,11 +55,7 @@ namespace ProductWebApp {
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             set {
-                if ((this._HyperLink1 != null)) {
-                }
                 this._HyperLink1 = value;
-                if ((this._HyperLink1 != null)) {
-                }
             }
         }
         

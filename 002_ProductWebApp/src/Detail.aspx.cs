@@ -7,7 +7,6 @@ namespace ProductWebApp {
     using System.Web.UI;
     using System.Web.UI.WebControls;
     using System.Web.UI.HtmlControls;
-    using Microsoft.VisualBasic.CompilerServices;
     
     public class Detail : System.Web.UI.Page {
         private System.Web.UI.WebControls.DataGrid _DetailsGrid;
@@ -261,11 +260,10 @@ namespace ProductWebApp {
                     break;
                 case 1:
                     PR = Tbl2.Rows[0];
-                    productname = Conversions.ToString(PR["productname"]);
-                    int prdcode = Conversions.ToInteger(PR["productid"]);
-                    R["refproductid"] = prdcode;
+                    productname = Convert.ToString(PR["productname"]);
+                    R["refproductid"] = Convert.ToInt32(PR["productid"]);
                     R["productname"] = productname;
-                    if ((price == 0)) price = Conversions.ToDecimal(PR["price"]);
+                    if ((price == 0)) price = Convert.ToDecimal(PR["price"]);
                     R["price"] = price;
                     R["num"] = suu;
                     R["comment"] = comm;
@@ -309,21 +307,11 @@ namespace ProductWebApp {
             // ProductsWebSrvを呼び出して、注文表を更新する。
             ProductExcel.ProductsWebSrv.Products Prod = new ProductExcel.ProductsWebSrv.Products();
             string newds;
-            int I;
-            DataRow R;
-            DataRow[] ErrortbyA;
-            int J;
-            DataRow R2;
-            DataRow[] ErrortbyB;
-            ErrortbyA = DS.Tables["orders"].GetErrors();
-            for (I = 0; (I <= (ErrortbyA.Length - 1)); I = (I + 1)) {
-                R = ErrortbyA[I];
+            foreach (DataRow R in DS.Tables["orders"].GetErrors()) {
                 R.ClearErrors();
             }
-            ErrortbyB = DS.Tables["details"].GetErrors();
-            for (J = 0; (J <= (ErrortbyB.Length - 1)); J = (J + 1)) {
-                R2 = ErrortbyB[J];
-                R2.ClearErrors();
+            foreach (DataRow R in DS.Tables["details"].GetErrors()) {
+                R.ClearErrors();
             }
             newds = Prod.UpdateOrderDetails(DS);
             DS.Clear();

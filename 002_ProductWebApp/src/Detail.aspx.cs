@@ -31,11 +31,11 @@ namespace ProductWebApp {
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             set {
-                if ((this._AcceptBtn != null)) {
+                if (this._AcceptBtn != null) {
                     this._AcceptBtn.Click -= new System.EventHandler(this.AcceptBtn_Click);
                 }
                 this._AcceptBtn = value;
-                if ((this._AcceptBtn != null)) {
+                if (this._AcceptBtn != null) {
                     this._AcceptBtn.Click += new System.EventHandler(this.AcceptBtn_Click);
                 }
             }
@@ -47,11 +47,11 @@ namespace ProductWebApp {
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             set {
-                if ((this._ResetBtn != null)) {
+                if (this._ResetBtn != null) {
                     this._ResetBtn.Click -= new System.EventHandler(this.ResetBtn_Click);
                 }
                 this._ResetBtn = value;
-                if ((this._ResetBtn != null)) {
+                if (this._ResetBtn != null) {
                     this._ResetBtn.Click += new System.EventHandler(this.ResetBtn_Click);
                 }
             }
@@ -83,11 +83,11 @@ namespace ProductWebApp {
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             set {
-                if ((this._NewButton != null)) {
+                if (this._NewButton != null) {
                     this._NewButton.Click -= new System.EventHandler(this.NewButton_Click);
                 }
                 this._NewButton = value;
-                if ((this._NewButton != null)) {
+                if (this._NewButton != null) {
                     this._NewButton.Click += new System.EventHandler(this.NewButton_Click);
                 }
             }
@@ -99,14 +99,14 @@ namespace ProductWebApp {
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             set {
-                if ((this._DetailsGrid != null)) {
+                if (this._DetailsGrid != null) {
                     this._DetailsGrid.UpdateCommand -= new System.Web.UI.WebControls.DataGridCommandEventHandler(this.DetailsGrid_UpdateCommand);
                     this._DetailsGrid.DeleteCommand -= new System.Web.UI.WebControls.DataGridCommandEventHandler(this.DetailsGrid_DeleteCommand);
                     this._DetailsGrid.EditCommand -= new System.Web.UI.WebControls.DataGridCommandEventHandler(this.DetailsGrid_EditCommand);
                     this._DetailsGrid.CancelCommand -= new System.Web.UI.WebControls.DataGridCommandEventHandler(this.DetailsGrid_CancelCommand);
                 }
                 this._DetailsGrid = value;
-                if ((this._DetailsGrid != null)) {
+                if (this._DetailsGrid != null) {
                     this._DetailsGrid.UpdateCommand += new System.Web.UI.WebControls.DataGridCommandEventHandler(this.DetailsGrid_UpdateCommand);
                     this._DetailsGrid.DeleteCommand += new System.Web.UI.WebControls.DataGridCommandEventHandler(this.DetailsGrid_DeleteCommand);
                     this._DetailsGrid.EditCommand += new System.Web.UI.WebControls.DataGridCommandEventHandler(this.DetailsGrid_EditCommand);
@@ -143,7 +143,7 @@ namespace ProductWebApp {
                 this.ErrLabel.Text = "注文IDが不正です";
                 this.ErrLabel.Visible = true;
             }
-            if ((this.IsPostBack == false)) {
+            if (!this.IsPostBack) {
                 DataSet DS = this.ReloadOrderDetails(this.OrderID);
                 this.DetailsGrid.DataSource = DS;
                 this.DetailsGrid.DataMember = "details";
@@ -165,8 +165,7 @@ namespace ProductWebApp {
             R["lastupdate"] = DateTime.Now;
             R["deleted"] = 0;
             R["subtotal"] = 0;
-            byte[] verbytes = new byte[8];
-            R["version"] = verbytes;
+            R["version"] = new byte[8];
             DS.Tables["details"].Rows.Add(R);
             this.DetailsGrid.DataSource = DS;
             this.DetailsGrid.DataMember = "details";
@@ -182,7 +181,7 @@ namespace ProductWebApp {
             int DetID = Convert.ToInt32(this.DetailsGrid.DataKeys[e.Item.ItemIndex]);
             DataSet DS;
             DataRow R;
-            if ((DetID < 0)) {
+            if (DetID < 0) {
                 DS = ((DataSet)(Session["DataSet"]));
                 R = DS.Tables["details"].Rows.Find(DetID);
                 DS.Tables["details"].Rows.Remove(R);
@@ -226,7 +225,7 @@ namespace ProductWebApp {
             DataRow R = DS.Tables["details"].Rows.Find(DetID);
             bool pnfromtextbox;
             string productname;
-            if ((e.Item.FindControl("productname").Visible == true)) {
+            if (e.Item.FindControl("productname").Visible) {
                 productname = ((TextBox)(e.Item.FindControl("productname"))).Text;
                 pnfromtextbox = true;
             }
@@ -263,7 +262,7 @@ namespace ProductWebApp {
                     productname = Convert.ToString(PR["productname"]);
                     R["refproductid"] = Convert.ToInt32(PR["productid"]);
                     R["productname"] = productname;
-                    if ((price == 0)) price = Convert.ToDecimal(PR["price"]);
+                    if (price == 0) price = Convert.ToDecimal(PR["price"]);
                     R["price"] = price;
                     R["num"] = suu;
                     R["comment"] = comm;
@@ -286,7 +285,7 @@ namespace ProductWebApp {
                     DDLprd.DataTextField = "productname";
                     DDLprd.DataValueField = "productname";
                     DDLprd.Visible = true;
-                    (e.Item.FindControl("productname")).Visible = false;
+                    e.Item.FindControl("productname").Visible = false;
                     DDLprd.DataBind();
                     break;
             }
@@ -317,7 +316,7 @@ namespace ProductWebApp {
             DS.Clear();
             DS.ReadXml(new System.IO.StringReader(newds), XmlReadMode.Auto);
             // 更新されたデータセットを使ってデータグリッドを再描画する。
-            if ((DS.HasErrors == true)) this.ErrLabel.Text = "更新時にいくつかのエラーがあり更新できませんでした"; else this.ErrLabel.Text = "正しく更新しました";
+            if (DS.HasErrors) this.ErrLabel.Text = "更新時にいくつかのエラーがあり更新できませんでした"; else this.ErrLabel.Text = "正しく更新しました";
             this.ErrLabel.Visible = true;
             this.DetailsGrid.DataSource = DS;
             this.DetailsGrid.DataMember = "details";

@@ -39,11 +39,11 @@ namespace ProductWebApp {
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             set {
-                if ((this._NewButton != null)) {
+                if (this._NewButton != null) {
                     this._NewButton.Click -= new System.EventHandler(this.NewButton_Click);
                 }
                 this._NewButton = value;
-                if ((this._NewButton != null)) {
+                if (this._NewButton != null) {
                     this._NewButton.Click += new System.EventHandler(this.NewButton_Click);
                 }
             }
@@ -65,14 +65,14 @@ namespace ProductWebApp {
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             set {
-                if ((this._OrdersGrid != null)) {
+                if (this._OrdersGrid != null) {
                     this._OrdersGrid.UpdateCommand -= new System.Web.UI.WebControls.DataGridCommandEventHandler(this.OrdersGrid_UpdateCommand);
                     this._OrdersGrid.EditCommand -= new System.Web.UI.WebControls.DataGridCommandEventHandler(this.OrdersGrid_EditCommand);
                     this._OrdersGrid.DeleteCommand -= new System.Web.UI.WebControls.DataGridCommandEventHandler(this.OrdersGrid_DeleteCommand);
                     this._OrdersGrid.CancelCommand -= new System.Web.UI.WebControls.DataGridCommandEventHandler(this.OrdersGrid_CancelCommand);
                 }
                 this._OrdersGrid = value;
-                if ((this._OrdersGrid != null)) {
+                if (this._OrdersGrid != null) {
                     this._OrdersGrid.UpdateCommand += new System.Web.UI.WebControls.DataGridCommandEventHandler(this.OrdersGrid_UpdateCommand);
                     this._OrdersGrid.EditCommand += new System.Web.UI.WebControls.DataGridCommandEventHandler(this.OrdersGrid_EditCommand);
                     this._OrdersGrid.DeleteCommand += new System.Web.UI.WebControls.DataGridCommandEventHandler(this.OrdersGrid_DeleteCommand);
@@ -97,7 +97,7 @@ namespace ProductWebApp {
         
         private void Page_Load(object sender, System.EventArgs e) {
             // Put user code to initialize the page here
-            if ((this.IsPostBack == false)) {
+            if (!this.IsPostBack) {
                 this.LoadOrders();
             }
         }
@@ -115,8 +115,7 @@ namespace ProductWebApp {
             R["orderdate"] = DateTime.Now;
             R["lastupdate"] = DateTime.Now;
             R["deleted"] = 0;
-            byte[] verbytes = new byte[8];
-            R["version"] = verbytes;
+            R["version"] = new byte[8];
             ((DataSet)(this.OrdersGrid.DataSource)).Tables["orders"].Rows.Add(R);
             this.OrdersGrid.DataBind();
             this.OrdersGrid.EditItemIndex = (this.OrdersGrid.Items.Count - 1);
@@ -144,10 +143,10 @@ namespace ProductWebApp {
             string comment = ((TextBox)(e.Item.FindControl("comment"))).Text;
             ProductExcel.ProductsWebSrv.Products Prod = new ProductExcel.ProductsWebSrv.Products();
             bool ret;
-            if ((OrdID < 0)) ret = (Prod.AddOrder(customername, zip, address, tel, comment) >= 0); else {
+            if (OrdID < 0) ret = (Prod.AddOrder(customername, zip, address, tel, comment) >= 0); else {
                 ret = Prod.UpdateOrder(OrdID, version, customername, zip, address, tel, comment);
             }
-            if ((ret == false)) this.ErrLabel.Text = "更新できませんでした。他のユーザーが変更または削除した可能性があります";
+            if (!ret) this.ErrLabel.Text = "更新できませんでした。他のユーザーが変更または削除した可能性があります";
             this.OrdersGrid.EditItemIndex = -1;
             this.LoadOrders();
         }
@@ -156,7 +155,7 @@ namespace ProductWebApp {
             int OrdID = Convert.ToInt32(this.OrdersGrid.DataKeys[e.Item.ItemIndex]);
             byte[] version = Convert.FromBase64String(((Label)(e.Item.FindControl("version"))).Text);
             ProductExcel.ProductsWebSrv.Products Prod = new ProductExcel.ProductsWebSrv.Products();
-            if ((Prod.DeleteOrder(OrdID, version) == false)) this.ErrLabel.Text = "削除できませんでした。他のユーザーが変更または削除した可能性があります";
+            if (!Prod.DeleteOrder(OrdID, version)) this.ErrLabel.Text = "削除できませんでした。他のユーザーが変更または削除した可能性があります";
             this.OrdersGrid.EditItemIndex = -1;
             this.LoadOrders();
         }

@@ -39,11 +39,11 @@ namespace ProductWebApp {
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             set {
-                if ((this._NewButton != null)) {
+                if (this._NewButton != null) {
                     this._NewButton.Click -= new System.EventHandler(this.NewButton_Click);
                 }
                 this._NewButton = value;
-                if ((this._NewButton != null)) {
+                if (this._NewButton != null) {
                     this._NewButton.Click += new System.EventHandler(this.NewButton_Click);
                 }
             }
@@ -55,14 +55,14 @@ namespace ProductWebApp {
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             set {
-                if ((this._ProductsGrid != null)) {
+                if (this._ProductsGrid != null) {
                     this._ProductsGrid.DeleteCommand -= new System.Web.UI.WebControls.DataGridCommandEventHandler(this.ProductsGrid_DeleteCommand);
                     this._ProductsGrid.CancelCommand -= new System.Web.UI.WebControls.DataGridCommandEventHandler(this.ProductsGrid_CancelCommand);
                     this._ProductsGrid.UpdateCommand -= new System.Web.UI.WebControls.DataGridCommandEventHandler(this.ProductsGrid_UpdateCommand);
                     this._ProductsGrid.EditCommand -= new System.Web.UI.WebControls.DataGridCommandEventHandler(this.ProductsGrid_EditCommand);
                 }
                 this._ProductsGrid = value;
-                if ((this._ProductsGrid != null)) {
+                if (this._ProductsGrid != null) {
                     this._ProductsGrid.DeleteCommand += new System.Web.UI.WebControls.DataGridCommandEventHandler(this.ProductsGrid_DeleteCommand);
                     this._ProductsGrid.CancelCommand += new System.Web.UI.WebControls.DataGridCommandEventHandler(this.ProductsGrid_CancelCommand);
                     this._ProductsGrid.UpdateCommand += new System.Web.UI.WebControls.DataGridCommandEventHandler(this.ProductsGrid_UpdateCommand);
@@ -97,7 +97,7 @@ namespace ProductWebApp {
         
         private void Page_Load(object sender, System.EventArgs e) {
             // Put user code to initialize the page here
-            if ((this.IsPostBack == false)) {
+            if (!this.IsPostBack) {
                 this.LoadProducts();
             }
         }
@@ -111,8 +111,7 @@ namespace ProductWebApp {
             R["comment"] = "";
             R["price"] = 0;
             R["deleted"] = 0;
-            byte[] verbytes = new byte[8];
-            R["version"] = verbytes;
+            R["version"] = new byte[8];
             T.Rows.Add(R);
             this.ProductsGrid.DataBind();
             this.ProductsGrid.EditItemIndex = (this.ProductsGrid.Items.Count - 1);
@@ -138,10 +137,10 @@ namespace ProductWebApp {
             string comment = ((TextBox)(e.Item.FindControl("comment"))).Text;
             ProductExcel.ProductsWebSrv.Products Prod = new ProductExcel.ProductsWebSrv.Products();
             bool ret;
-            if ((ProdID < 0)) ret = Prod.AddProduct(productname, price, comment); else {
+            if (ProdID < 0) ret = Prod.AddProduct(productname, price, comment); else {
                 ret = Prod.UpdateProduct(ProdID, version, productname, price, comment);
             }
-            if ((ret == false)) this.ErrLabel.Text = "更新できませんでした。他のユーザーが変更または削除した可能性があります";
+            if (!ret) this.ErrLabel.Text = "更新できませんでした。他のユーザーが変更または削除した可能性があります";
             this.ProductsGrid.EditItemIndex = -1;
             this.LoadProducts();
         }
@@ -150,7 +149,7 @@ namespace ProductWebApp {
             int ProdID = Convert.ToInt32(this.ProductsGrid.DataKeys[e.Item.ItemIndex]);
             byte[] version = Convert.FromBase64String(((Label)(e.Item.FindControl("version"))).Text);
             ProductExcel.ProductsWebSrv.Products Prod = new ProductExcel.ProductsWebSrv.Products();
-            if ((Prod.DeleteProduct(ProdID, version) == false)) this.ErrLabel.Text = "削除できませんでした。他のユーザーが変更または削除した可能性があります";
+            if (!Prod.DeleteProduct(ProdID, version)) this.ErrLabel.Text = "削除できませんでした。他のユーザーが変更または削除した可能性があります";
             this.ProductsGrid.EditItemIndex = -1;
             this.LoadProducts();
         }

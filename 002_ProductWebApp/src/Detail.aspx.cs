@@ -234,8 +234,8 @@ namespace ProductWebApp {
                 pnfromtextbox = false;
             }
             decimal price;
-            int suu;
-            if (!decimal.TryParse(((TextBox)(e.Item.FindControl("price"))).Text, out price) || !int.TryParse(((TextBox)(e.Item.FindControl("num"))).Text, out suu)) {
+            int num;
+            if (!decimal.TryParse(((TextBox)(e.Item.FindControl("price"))).Text, out price) || !int.TryParse(((TextBox)(e.Item.FindControl("num"))).Text, out num)) {
                 Label NumMsg = ((Label)(e.Item.FindControl("destmsg")));
                 NumMsg.Text = "<BR>価格と数量には数値を入力してください";
                 NumMsg.Visible = true;
@@ -264,9 +264,9 @@ namespace ProductWebApp {
                     R["productname"] = productname;
                     if (price == 0) price = Convert.ToDecimal(PR["price"]);
                     R["price"] = price;
-                    R["num"] = suu;
+                    R["num"] = num;
                     R["comment"] = comm;
-                    R["subtotal"] = (suu * price);
+                    R["subtotal"] = num * price;
                     R["lastupdate"] = DateTime.Now;
                     Session["DataSet"] = DS;
                     this.DetailsGrid.EditItemIndex = -1;

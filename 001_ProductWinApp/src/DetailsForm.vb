@@ -17,12 +17,12 @@ Partial Public Class DetailsForm
 
 	''' <summary>
 	''' Call only once per form, because each call adds new Text bindings and binding the same
-	''' property twice throws. rowcnt is the index of the orders row to show.
+	''' property twice throws. rowindex is the index of the orders row to show.
 	''' </summary>
-	Public Sub SetDetailSet(ByVal dSet As DataSet, ByVal rowcnt As Integer)
+	Public Sub SetDetailSet(ByVal dSet As DataSet, ByVal rowindex As Integer)
 		Dim cm As CurrencyManager
 		DetailSet = dSet
-		EditPos = rowcnt
+		EditPos = rowindex
 		Me.orderidText.DataBindings.Add("Text", DetailSet.Tables("orders"), "orderid")
 		Me.customernameText.DataBindings.Add("Text", DetailSet.Tables("orders"), "customername")
 		Me.totalText.DataBindings.Add("Text", DetailSet.Tables("orders"), "total")

@@ -1,4 +1,3 @@
-Imports Microsoft.VisualBasic.CompilerServices
 Imports excel = Microsoft.Office.Interop.Excel
 
 Public Class OfficeCodeBehind

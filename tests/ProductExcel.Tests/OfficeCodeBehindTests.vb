@@ -1,4 +1,4 @@
-' Jobs 23-26 (JOBS.md) through OfficeCodeBehind as Excel calls it, on the Excel stand-in, against the
+' OfficeCodeBehind driven as Excel calls it, on the Excel stand-in, and the SOAP proxy, against the
 ' running service (hosting/start.sh).
 Public Class OfficeCodeBehindTests
     Private ReadOnly book As New Workbook

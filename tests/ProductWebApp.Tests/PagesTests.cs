@@ -4,7 +4,7 @@ namespace ProductWebApp.Tests {
     using ProductExcel.ProductsWebSrv;
     using Xunit;
 
-    // Jobs 20-22: the pages under http://localhost/ProductWebApp/, driven as a browser drives them,
+    // The pages under http://localhost/ProductWebApp/, driven as a browser drives them,
     // against the running service. Each test makes its own rows, named uniquely.
     public class PagesTests {
         private readonly Products Srv = new Products();

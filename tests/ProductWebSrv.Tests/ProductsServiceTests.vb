@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 1-14: every web method through the SOAP proxy, against the running service and database.
+''' Every web method through the SOAP proxy, against the running service and database.
 ''' Each test makes its own rows, named uniquely.
 ''' </summary>
 Public Class ProductsServiceTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 15-19 (JOBS.md): the Windows Forms client driven through MainForm's menu and the forms' buttons,
+''' The Windows Forms client driven through MainForm's menu and the forms' buttons,
 ''' on the display in DISPLAY, against the running service (hosting/start.sh). Each test makes its own rows.
 ''' </summary>
 Public Class ClientTests

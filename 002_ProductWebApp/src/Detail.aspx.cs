@@ -123,8 +123,7 @@ namespace ProductWebApp {
         
         private System.Data.DataSet ReloadOrderDetails(int orderid) {
             ProductExcel.ProductsWebSrv.Products Prod = new ProductExcel.ProductsWebSrv.Products();
-            DataSet DS = Prod.GetDetails(orderid);
-            return DS;
+            return Prod.GetDetails(orderid);
         }
         
         // Displays the contents of the Details table belonging to the order specified by the id= argument
